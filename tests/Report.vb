@@ -11,9 +11,9 @@ Public Module Report
     Public Const Url As String = "http://127.0.0.1:8080/InOutStockReport.aspx"
     Public LastHeaders As WebHeaderCollection
 
-    Public Function Open(ByVal query As String) As String
+    Public Function Open(ByVal query As String, Optional ByVal pageUrl As String = Url) As String
         Using client As New WebClient With {.Encoding = Text.Encoding.UTF8}
-            Return client.DownloadString(Url & "?" & query)
+            Return client.DownloadString(pageUrl & "?" & query)
         End Using
     End Function
 
