@@ -1,13 +1,13 @@
 -- A small sample: two inventories, documents before this month, on its first day and today
 INSERT INTO ProductLevel VALUES (1, 'Head Office', 1), (2, 'Siam Branch', 0);
--- Role 1 views both inventories, role 2 the branch alone
+-- Role 1 views both inventories, role 2 the branch alone; staff 1 has role 1, staff 2 role 2
 INSERT INTO StaffRoleInventory VALUES (1, 1), (1, 2), (2, 2);
-INSERT INTO Staffs VALUES (1, 'Somchai', 'Jaidee'), (2, 'Anna', 'Smith');
+INSERT INTO Staffs VALUES (1, 'Somchai', 'Jaidee', 1), (2, 'Anna', 'Smith', 2);
 INSERT INTO documenttype VALUES (1, 1, 'Receive', 1), (1, 2, 'รับสินค้า', 1), (2, 1, 'Requisition', -1), (2, 2, 'เบิกสินค้า', -1);
 INSERT INTO MaterialGroup VALUES (1, 'Food', 0), (2, 'Beverage', 0), (3, 'Old Stock', 1);
 INSERT INTO MaterialDept VALUES (1, 1, 'Meat', 0), (2, 1, 'Vegetable', 0), (3, 2, 'Soft Drink', 0), (4, 3, 'Old Shelf', 1);
 INSERT INTO Materials VALUES (1, 1, 'M001', 'Pork', 'kg', 0), (2, 1, 'M002', 'Chicken', 'kg', 0),
-  (3, 2, 'V001', 'Cabbage', 'kg', 0), (4, 3, 'D001', 'Cola', 'bottle', 0);
+  (3, 2, 'V001', 'Cabbage', 'kg', 0), (4, 3, 'D001', 'Cola <330 ml>', 'bottle', 0);
 SET @first = DATE_FORMAT(CURDATE(), '%Y-%m-01');
 INSERT INTO Document VALUES
   (1, 1, 1, 'RC-0001', @first - INTERVAL 5 DAY, 0),

@@ -15,7 +15,8 @@ CREATE TABLE StaffRoleInventory (
 CREATE TABLE Staffs (
   StaffID INT NOT NULL PRIMARY KEY,
   StaffFirstName VARCHAR(50) NOT NULL,
-  StaffLastName VARCHAR(50) NOT NULL
+  StaffLastName VARCHAR(50) NOT NULL,
+  StaffRoleID INT NOT NULL -- the role that says which inventories the staff may view
 );
 
 -- A document type's name in each language; MovementInStock: 1 goes in, -1 goes out

@@ -16,6 +16,7 @@ Namespace ClsWebInventory
     Public Class Staff_Data
         Public StaffFirstName As String
         Public StaffLastName As String
+        Public StaffRoleID As Integer
     End Class
 
     Public Class Shops
@@ -76,12 +77,12 @@ Namespace ClsWebInventory
     Public Class Staffs
 
         Public Shared Function StaffInfo(ByVal objDB As CDBUtil, ByVal objCnn As MySqlConnection, ByVal staffID As Integer, ByRef staffData As Staff_Data, ByRef errMsg As String) As Boolean
-            Dim dt As DataTable = objDB.List("SELECT StaffFirstName,StaffLastName FROM Staffs WHERE StaffID=@StaffID", objCnn, New MySqlParameter("@StaffID", staffID))
+            Dim dt As DataTable = objDB.List("SELECT StaffFirstName,StaffLastName,StaffRoleID FROM Staffs WHERE StaffID=@StaffID", objCnn, New MySqlParameter("@StaffID", staffID))
             If dt.Rows.Count = 0 Then
                 errMsg = "Staff " & staffID & " not found"
                 Return False
             End If
-            staffData = New Staff_Data With {.StaffFirstName = dt.Rows(0)("StaffFirstName"), .StaffLastName = dt.Rows(0)("StaffLastName")}
+            staffData = New Staff_Data With {.StaffFirstName = dt.Rows(0)("StaffFirstName"), .StaffLastName = dt.Rows(0)("StaffLastName"), .StaffRoleID = dt.Rows(0)("StaffRoleID")}
             Return True
         End Function
 

@@ -88,9 +88,9 @@ Public Class Inventory_InOutStockReport
         If (Request.QueryString("StaffID") IsNot Nothing) And IsNumeric(Request.QueryString("StaffID")) Then
             staffID = CInt(Request.QueryString("StaffID"))
         End If
-        If (Request.QueryString("StaffRoleID") IsNot Nothing) And IsNumeric(Request.QueryString("StaffRoleID")) Then
-            staffRoleID = CInt(Request.QueryString("StaffRoleID"))
-        End If
+        'The role is the staff's own, as the database holds it; none for an unknown staff
+        Dim staffData As Staff_Data = Nothing
+        staffRoleID = If(Staffs.StaffInfo(objDB, objCnn, staffID, staffData, ""), staffData.StaffRoleID, 0)
 
 
         pms_url = "&LangID=" & langID & "&StaffID=" & staffID & "&StaffRoleID=" & staffRoleID & "&InvenID=" & Request.QueryString("InvenID")
@@ -600,7 +600,7 @@ Public Class Inventory_InOutStockReport
             PrepareDataReportInOutStock(1, materialHasMovement, dateFrom.Day, dateFrom.Month, dateFrom.Year, dateTo.Day, dateTo.Month, dateTo.Year, CInt(groupOfInvId), materialGroupId, materialDeptId, materialCode, langId, strError)
 
         Catch ex As Exception
-
+            msgResponse.Text = ex.Message
         End Try
     End Sub
     Public Sub PrepareDataReportInOutStock(viewReportBy As Integer, hasMoveMent As Boolean, fromDay As Integer, fromMonth As Integer, fromYear As Integer, toDay As Integer, toMonth As Integer, toYear As Integer, groupOfInvId As Integer, mGroupId As Integer, mDeptId As Integer, mCode As String, langId As Integer, ByRef resultData As String)
@@ -727,20 +727,20 @@ Public Class Inventory_InOutStockReport
 
                         strSQL.Append("<td style=""text-align:left;""></td>")
                         strSQL.Append("<td style=""text-align:left;""></td>")
-                        strSQL.Append("<td style=""text-align:left;""><b>" & StockCardInOut.Rows(i)("MaterialCode") & "</b></td>")
-                        strSQL.Append("<td style=""text-align:left;""><b>" & StockCardInOut.Rows(i)("MaterialName") & "</b></td>")
+                        strSQL.Append("<td style=""text-align:left;""><b>" & HttpUtility.HtmlEncode(StockCardInOut.Rows(i)("MaterialCode")) & "</b></td>")
+                        strSQL.Append("<td style=""text-align:left;""><b>" & HttpUtility.HtmlEncode(StockCardInOut.Rows(i)("MaterialName")) & "</b></td>")
                         strSQL.Append("<td style=""text-align:center;""></td>")
                         strSQL.Append("<td style=""text-align:center;""></td>")
-                        strSQL.Append("<td style=""text-align:center;""><b>" & StockCardInOut.Rows(i)("UnitName") & "</b></td>")
+                        strSQL.Append("<td style=""text-align:center;""><b>" & HttpUtility.HtmlEncode(StockCardInOut.Rows(i)("UnitName")) & "</b></td>")
                         Doc_Items_Pos = 0
                     Case 5 'header product Group Dept
 
                         strSQL.Append("<td style=""text-align:left;""></td>")
                         strSQL.Append("<td style=""text-align:left;""></td>")
                         If StockCardInOut.Rows(i)("MaterialDeptID") = -1 And StockCardInOut.Rows(i)("MaterialID") = -1 Then
-                            strSQL.Append("<td style=""text-align:left;""><b>Group :" & StockCardInOut.Rows(i)("MaterialGroupName") & "</b></td>")
+                            strSQL.Append("<td style=""text-align:left;""><b>Group :" & HttpUtility.HtmlEncode(StockCardInOut.Rows(i)("MaterialGroupName")) & "</b></td>")
                         ElseIf StockCardInOut.Rows(i)("MaterialDeptID") <> -1 And StockCardInOut.Rows(i)("MaterialID") = -1 Then
-                            strSQL.Append("<td style=""text-align:left;""><b>Dept :" & StockCardInOut.Rows(i)("MaterialDeptName") & "</b></td>")
+                            strSQL.Append("<td style=""text-align:left;""><b>Dept :" & HttpUtility.HtmlEncode(StockCardInOut.Rows(i)("MaterialDeptName")) & "</b></td>")
                         End If
 
                         strSQL.Append("<td style=""text-align:left;""></td>")
@@ -767,12 +767,12 @@ Public Class Inventory_InOutStockReport
 
                         strSQL.Append("<td style=""text-align:center;"">" & Doc_Items_Pos + 1 & ".</td>")
                         strSQL.Append("<td style=""text-align:left;"">" & StockCardInOut.Rows(i)("DocumentDate") & "</td>")
-                        strSQL.Append("<td style=""text-align:left;"">" & StockCardInOut.Rows(i)("DocumentNumber") & "</td>")
+                        strSQL.Append("<td style=""text-align:left;"">" & HttpUtility.HtmlEncode(StockCardInOut.Rows(i)("DocumentNumber")) & "</td>")
 
                         Dim criteria As String = "DocumentTypeID=" & StockCardInOut.Rows(i)("DocumentTypeID")
                         Dim DocumentTypeRows As DataRow() = DocumentTypeResult.Select(criteria)
                         If DocumentTypeRows.GetUpperBound(0) >= 0 Then
-                            strSQL.Append("<td style=""text-align:left;"">" & DocumentTypeRows(0)("DocumentTypeName") & "</td>")
+                            strSQL.Append("<td style=""text-align:left;"">" & HttpUtility.HtmlEncode(DocumentTypeRows(0)("DocumentTypeName")) & "</td>")
                         Else
                             strSQL.Append("<td style=""text-align:left;""></td>")
                         End If
@@ -792,7 +792,7 @@ Public Class Inventory_InOutStockReport
                         Dim invData As String = "ProductLevelID=" & groupOfInvId
                         Dim InvDataRows As DataRow() = InvDataResult.Select(invData)
                         If InvDataRows.GetUpperBound(0) >= 0 Then
-                            strSQL.Append("<td style=""text-align:left;""><b>" & InvDataRows(0)("ProductLevelName") & "</b></td>")
+                            strSQL.Append("<td style=""text-align:left;""><b>" & HttpUtility.HtmlEncode(InvDataRows(0)("ProductLevelName")) & "</b></td>")
                         Else
                             strSQL.Append("<td style=""text-align:left;""></td>")
                         End If
@@ -883,7 +883,9 @@ Public Class Inventory_InOutStockReport
 
 
         Catch ex As Exception
-
+            'No file when the report fails: the page tells why
+            msgResponse.Text = ex.Message
+            Exit Sub
         End Try
 
         Dim fileName As String = "ReportInOutStock_" & DateTime.Now.ToString("ddMMyyyHHmmss")

@@ -28,7 +28,8 @@ Public Class PageTests
         Assert.DoesNotContain("Old Stock", page)
         Assert.DoesNotContain("Old Shelf", page)
 
-        page = Open("LangID=2&StaffID=1&StaffRoleID=2&InvenID=2")
+        'Staff 2's role is 2, whatever role the address names
+        page = Open("LangID=2&StaffID=2&StaffRoleID=1&InvenID=2")
         Assert.Contains("<span id=""lb2"">คลังสินค้า</span>", page)
         Assert.Contains(">มกราคม</option>", page)
         Assert.Contains("<option selected=""selected"" value=""2"">Siam Branch</option>", page)
@@ -42,7 +43,7 @@ Public Class PageTests
                       "1.|" & FirstDay & "|RQ-0001|Requisition|0|5.00|15.00", "2.|" & ToDate & "|RC-0002|Receive|8.00|0|23.00", "Total 2 Document|8.00|5.00", "",
                       "M002|Chicken|kg", "Total 0 Document|0|0", "",
                       "Dept :Vegetable", "V001|Cabbage|kg", "1.|" & ToDate & "|RC-0002|Receive|12.00|0|12.00", "Total 1 Document|12.00|0", "",
-                      "Group :Beverage", "Dept :Soft Drink", "D001|Cola|bottle", "Total 0 Document|0|0", "",
+                      "Group :Beverage", "Dept :Soft Drink", "D001|Cola &lt;330 ml&gt;|bottle", "Total 0 Document|0|0", "",
                       "Head Office|20.00|5.00|45.00"},
                      Rows(Post(Query, page, "__EVENTTARGET", "btnSearch")))
 
@@ -70,11 +71,15 @@ Public Class PageTests
     End Sub
 
     <Fact>
-    Public Sub ExportAnswersTheReportAsAnAttachment()
+    Public Sub ExportAnswersTheReportAsAnAttachmentAndNoFileForAnImpossibleDate()
         Dim page As String = Open(Query)
         Dim file As String = Post(Query, page, "__EVENTTARGET", "btnExportExcel")
         Assert.Matches("^attachment; filename=ReportInOutStock_\d{14}\.xls$", LastHeaders("Content-Disposition"))
         Assert.Equal(Rows(Post(Query, page, "__EVENTTARGET", "btnSearch")), Rows(file))
         Assert.Contains("Head Office|20.00|5.00|45.00", Rows(file))
+
+        Dim impossible As String = Post(Query, page, "__EVENTTARGET", "btnExportExcel", "RdoDocs_DdlDay", "31", "RdoDocs_DdlMonth", "2")
+        Assert.Null(LastHeaders("Content-Disposition"))
+        Assert.Matches("<span id=""msgResponse"">[^<]+</span>", impossible)
     End Sub
 End Class
