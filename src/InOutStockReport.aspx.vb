@@ -95,9 +95,9 @@ Public Class Inventory_InOutStockReport
 
         pms_url = "&LangID=" & langID & "&StaffID=" & staffID & "&StaffRoleID=" & staffRoleID & "&InvenID=" & Request.QueryString("InvenID")
 
-        Dim result2 = New List(Of Shop_Data)
+        Dim defaultInventory = New List(Of Shop_Data)
 
-        Shops.InventoryDefault(objDB, objCnn, result2, "")
+        Shops.InventoryDefault(objDB, objCnn, defaultInventory, "")
         If Request.QueryString("InvenID") = 1 Then
             'default จะเป็น HQ
             headHQOrBranch = 0 'HQ
@@ -428,7 +428,7 @@ Public Class Inventory_InOutStockReport
 
     End Sub
 
-    Public Function PrepareDataReportInOutStockForExport(viewReportBy As Integer, hasMoveMent As Boolean, fromDay As Integer, fromMonth As Integer, fromYear As Integer, toDay As Integer, toMonth As Integer, toYear As Integer, groupOfInvId As Integer, mGroupId As Integer, mDeptId As Integer, mCode As String, langId As Integer) As DataTable
+    Public Function PrepareDataReportInOutStockForExport(viewReportBy As Integer, hasMovement As Boolean, fromDay As Integer, fromMonth As Integer, fromYear As Integer, toDay As Integer, toMonth As Integer, toYear As Integer, groupOfInvId As Integer, mGroupId As Integer, mDeptId As Integer, mCode As String, langId As Integer) As DataTable
         Dim result = New DataTable
         Dim do_result = New DataTable
         Dim resultNew = New DataTable
@@ -455,9 +455,9 @@ Public Class Inventory_InOutStockReport
 
         Select Case viewReportBy
             Case 1
-                CreateStockCardInOutForBackOffice(objDB, objCnn, 1, hasMoveMent, groupOfInvId, fromDay, fromMonth, fromYear, toDay, toMonth, toYear, mGroupId, mDeptId, mCode, 0, 0, 0, 0, 2, token, result, paramRefNo)
+                CreateStockCardInOutForBackOffice(objDB, objCnn, 1, hasMovement, groupOfInvId, fromDay, fromMonth, fromYear, toDay, toMonth, toYear, mGroupId, mDeptId, mCode, 0, 0, 0, 0, 2, token, result, paramRefNo)
             Case 2
-                CreateStockCardInOutForBackOffice(objDB, objCnn, 2, hasMoveMent, groupOfInvId, fromDay, fromMonth, fromYear, toDay, toMonth, toYear, mGroupId, mDeptId, mCode, 0, 0, 0, 0, 2, token, result, paramRefNo)
+                CreateStockCardInOutForBackOffice(objDB, objCnn, 2, hasMovement, groupOfInvId, fromDay, fromMonth, fromYear, toDay, toMonth, toYear, mGroupId, mDeptId, mCode, 0, 0, 0, 0, 2, token, result, paramRefNo)
             Case Else
         End Select
 
@@ -582,7 +582,7 @@ Public Class Inventory_InOutStockReport
         Dim pageNumberEnd As Integer = 0
 
         Dim result_data As New DataTable
-        Dim strError As String = ""
+        Dim reportHtml As String = ""
 
 
         Dim errorMsg As String = ""
@@ -597,13 +597,13 @@ Public Class Inventory_InOutStockReport
             dateFrom = New DateTime(yearFrom, monthFrom, dayFrom)
             dateTo = New DateTime(yearTo, monthTo, dayTo)
 
-            PrepareDataReportInOutStock(1, materialHasMovement, dateFrom.Day, dateFrom.Month, dateFrom.Year, dateTo.Day, dateTo.Month, dateTo.Year, CInt(groupOfInvId), materialGroupId, materialDeptId, materialCode, langId, strError)
+            PrepareDataReportInOutStock(1, materialHasMovement, dateFrom.Day, dateFrom.Month, dateFrom.Year, dateTo.Day, dateTo.Month, dateTo.Year, CInt(groupOfInvId), materialGroupId, materialDeptId, materialCode, langId, reportHtml)
 
         Catch ex As Exception
             msgResponse.Text = ex.Message
         End Try
     End Sub
-    Public Sub PrepareDataReportInOutStock(viewReportBy As Integer, hasMoveMent As Boolean, fromDay As Integer, fromMonth As Integer, fromYear As Integer, toDay As Integer, toMonth As Integer, toYear As Integer, groupOfInvId As Integer, mGroupId As Integer, mDeptId As Integer, mCode As String, langId As Integer, ByRef resultData As String)
+    Public Sub PrepareDataReportInOutStock(viewReportBy As Integer, hasMovement As Boolean, fromDay As Integer, fromMonth As Integer, fromYear As Integer, toDay As Integer, toMonth As Integer, toYear As Integer, groupOfInvId As Integer, mGroupId As Integer, mDeptId As Integer, mCode As String, langId As Integer, ByRef resultData As String)
         Dim errorMsg As String = ""
         Dim strSQL As New System.Text.StringBuilder
 
@@ -639,13 +639,13 @@ Public Class Inventory_InOutStockReport
 
         Select Case viewReportBy
             Case 1
-                CreateStockCardInOutForBackOffice(objDB, objCnn, 1, hasMoveMent, groupOfInvId, fromDay, fromMonth, fromYear, toDay, toMonth, toYear, mGroupId, mDeptId, mCode, 0, 0, 0, 0, 2, token, StockCardInOut, paramRefNo)
+                CreateStockCardInOutForBackOffice(objDB, objCnn, 1, hasMovement, groupOfInvId, fromDay, fromMonth, fromYear, toDay, toMonth, toYear, mGroupId, mDeptId, mCode, 0, 0, 0, 0, 2, token, StockCardInOut, paramRefNo)
 
             Case 2
 
-                CreateStockCardInOutForBackOffice(objDB, objCnn, 2, hasMoveMent, groupOfInvId, fromDay, fromMonth, fromYear, toDay, toMonth, toYear, mGroupId, mDeptId, mCode, 0, 0, 0, 0, 2, token, StockCardInOut, paramRefNo)
+                CreateStockCardInOutForBackOffice(objDB, objCnn, 2, hasMovement, groupOfInvId, fromDay, fromMonth, fromYear, toDay, toMonth, toYear, mGroupId, mDeptId, mCode, 0, 0, 0, 0, 2, token, StockCardInOut, paramRefNo)
         End Select
-        Dim resulDisplaytData As String = ""
+        Dim resultDisplayData As String = ""
         Dim intNumber As Integer = 0
 
 
@@ -692,7 +692,7 @@ Public Class Inventory_InOutStockReport
             'Convert number of Records to Pages
             pageAll = System.Math.Ceiling(totalRowsInDatabase / pageSize)
             pageAll = CDbl(String.Format("{0:N}", pageAll))
-            resulDisplaytData = "<span>View  " & totalRowsInDatabase & " records</div>"
+            resultDisplayData = "<span>View  " & totalRowsInDatabase & " records</div>"
 
             If intDisplay > pageAll Then
                 intDisplay = pageAll
@@ -789,8 +789,8 @@ Public Class Inventory_InOutStockReport
                         strSQL.Append("<td style=""text-align:left;""></td>")
                         strSQL.Append("<td style=""text-align:center;""></td>")
 
-                        Dim invData As String = "ProductLevelID=" & groupOfInvId
-                        Dim InvDataRows As DataRow() = InvDataResult.Select(invData)
+                        Dim criteria As String = "ProductLevelID=" & groupOfInvId
+                        Dim InvDataRows As DataRow() = InvDataResult.Select(criteria)
                         If InvDataRows.GetUpperBound(0) >= 0 Then
                             strSQL.Append("<td style=""text-align:left;""><b>" & HttpUtility.HtmlEncode(InvDataRows(0)("ProductLevelName")) & "</b></td>")
                         Else
@@ -865,7 +865,7 @@ Public Class Inventory_InOutStockReport
         Dim pageNumberEnd As Integer = 0
 
         Dim result_data As New DataTable
-        Dim strError As String = ""
+        Dim reportHtml As String = ""
 
 
         Dim errorMsg As String = ""
@@ -879,7 +879,7 @@ Public Class Inventory_InOutStockReport
             dateFrom = New DateTime(yearFrom, monthFrom, dayFrom)
             dateTo = New DateTime(yearTo, monthTo, dayTo)
 
-            PrepareDataReportInOutStock(1, materialHasMovement, dateFrom.Day, dateFrom.Month, dateFrom.Year, dateTo.Day, dateTo.Month, dateTo.Year, CInt(groupOfInvId), materialGroupId, materialDeptId, materialCode, langId, strError)
+            PrepareDataReportInOutStock(1, materialHasMovement, dateFrom.Day, dateFrom.Month, dateFrom.Year, dateTo.Day, dateTo.Month, dateTo.Year, CInt(groupOfInvId), materialGroupId, materialDeptId, materialCode, langId, reportHtml)
 
 
         Catch ex As Exception
@@ -894,7 +894,7 @@ Public Class Inventory_InOutStockReport
         context.Response.Charset = "utf-8"
         context.Response.ContentEncoding = System.Text.Encoding.GetEncoding("utf-8")
         context.Response.AppendHeader("Content-Disposition", "attachment; filename=" & fileName & ".xls")
-        context.Response.Write(strError.ToString())
+        context.Response.Write(reportHtml.ToString())
         context.Response.End()
 
     End Sub
