@@ -339,15 +339,13 @@ Public Class Inventory_InOutStockReport
     Public Function StaffInfo(ByVal staffId As Integer) As String
         Dim errMsg As String = ""
         Dim staffData As ClsWebInventory.Staff_Data = Nothing
-        Dim staffName As String
         Dim result As String = ""
         If Staffs.StaffInfo(objDB, objCnn, staffId, staffData, errMsg) Then
             result = staffData.StaffFirstName & "  " & staffData.StaffLastName
         Else
             result = ""
         End If
-        staffName = result
-        Return staffName
+        Return result
     End Function
 
 #End Region
@@ -686,12 +684,10 @@ Public Class Inventory_InOutStockReport
             Dim cntDisplay As Integer = 0
             Dim cntDen As Integer = 0
 
-            Dim docRows = StockCardInOut.Rows.Count
             ' Total number of records stored in the Database
-            totalRowsInDatabase = docRows
+            totalRowsInDatabase = StockCardInOut.Rows.Count
             'Convert number of Records to Pages
             pageAll = System.Math.Ceiling(totalRowsInDatabase / pageSize)
-            pageAll = CDbl(String.Format("{0:N}", pageAll))
             resultDisplayData = "<span>View  " & totalRowsInDatabase & " records</div>"
 
             If intDisplay > pageAll Then
@@ -812,7 +808,7 @@ Public Class Inventory_InOutStockReport
         strSQL.Append("<tr>")
         strSQL.Append("<td colspan=""7"">")
         strSQL.Append("<div class=""pagination"">")
-        strSQL.Append("<span>View  " & CInt((fromRow) + (1)) & "-" & CInt((toRow) + (1)) & " of " & Format(CInt(totalRowsInDatabase), "#,##0") & "</span>  ")
+        strSQL.Append("<span>View  " & (fromRow + 1) & "-" & (toRow + 1) & " of " & Format(totalRowsInDatabase, "#,##0") & "</span>  ")
         strSQL.Append("<span>  Page</span>")
         strSQL.Append("<select name=""ddlDisplay"" id=""ddlDisplay"" style=""width:50px;"" onchange=""submit()"">")
         For h As Integer = 1 To pageAll
@@ -894,7 +890,7 @@ Public Class Inventory_InOutStockReport
         context.Response.Charset = "utf-8"
         context.Response.ContentEncoding = System.Text.Encoding.GetEncoding("utf-8")
         context.Response.AppendHeader("Content-Disposition", "attachment; filename=" & fileName & ".xls")
-        context.Response.Write(reportHtml.ToString())
+        context.Response.Write(reportHtml)
         context.Response.End()
 
     End Sub
